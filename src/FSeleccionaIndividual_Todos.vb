@@ -80,6 +80,39 @@ Public Class FSeleccionaIndividual_Todos
         Me.Close()
     End Sub
 
+    ''' <summary>
+    ''' Opens the import with the chosen scope: no key and no cycle for all students, the key for
+    ''' one student, the cycle and period of the chosen item for one semester.
+    ''' </summary>
+    Private Sub b_continuar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles b_continuar.Click
+        Dim clave_unica As String = "", ciclo As String = "", periodo As String = ""
+        If objTipo = TIPO.INDIVIDUAL Then
+            If Not EsNumero(Me.TextBox1.Text.Trim) Then
+                If Me.TextBox1.Text.Trim <> "" Then
+                    MessageBox.Show("La clave única debe tener sólo números", "AVISO", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                End If
+                Return
+            End If
+            clave_unica = Me.TextBox1.Text.Trim
+        ElseIf objTipo = TIPO.POR_SEMESTRE Then
+            If Me.cbCiclos.SelectedIndex = -1 Then
+                MessageBox.Show("Es necesario seleccionar el ciclo escolar", "AVISO", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Return
+            End If
+            ' Items read "ciclo  periodo", as the Load handler writes them.
+            Dim partes As String() = CStr(Me.cbCiclos.SelectedItem).Split(New String() {"  "}, StringSplitOptions.RemoveEmptyEntries)
+            ciclo = partes(0).Trim
+            periodo = partes(1).Trim
+        ElseIf objTipo <> TIPO.TODOS Then
+            MessageBox.Show("Es necesario elegir una opción", "AVISO", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Return
+        End If
+        Dim importar As New FImportar_DUI(My.Settings.conexion, modifico, clave_entidad, clave_unica, ciclo, periodo)
+        Me.Hide()
+        importar.ShowDialog()
+        Me.Close()
+    End Sub
+
 
     Private Sub rb_todos_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles rb_todos.CheckedChanged
         ' CheckedChanged fires on both check and uncheck. Only the newly checked button acts, so
