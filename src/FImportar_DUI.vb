@@ -582,7 +582,7 @@ Public Class FImportar_DUI
                 End If
 
                 .SelectCommand.Parameters.Add("@calif", SqlDbType.Char, 4)
-                .SelectCommand.Parameters("@calif").Value = calificacion.Trim
+                .SelectCommand.Parameters("@calif").Value = calFormateada.Trim
 
                 .SelectCommand.Parameters.Add("@edo_materia", SqlDbType.Char, 1)
                 .SelectCommand.Parameters("@edo_materia").Value = edo_materia
@@ -1329,6 +1329,7 @@ Public Class FImportar_DUI
                     Else
                         ErrorMsg = "DUI reporta: Ocurrió un Error al consultar Kardex..."
                     End If
+                    MessageBox.Show(ErrorMsg, "ERROR", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Else
                     For Each kvp As List(Of InformacionDUI.Registro) In matriculaInscritosDUI.Values
 

@@ -18,7 +18,7 @@ if ! "$pgbin/pg_isready" -q -h /tmp -p 5439; then
   fi
   su postgres -c "'$pgbin/pg_ctl' -D '$pgdata' -o \"-p 5439 -k /tmp -c listen_addresses=''\" -l '$pgdata/log' -w start" > /dev/null
 fi
-psql="psql -h /tmp -p 5439 -U postgres -v ON_ERROR_STOP=1 -q"
+psql="env PGOPTIONS=-cclient_min_messages=warning psql -h /tmp -p 5439 -U postgres -v ON_ERROR_STOP=1 -q"
 $psql -d postgres -tAc "select 1 from pg_database where datname = 'importardui'" | grep -q 1 \
   || $psql -d postgres -c "create database importardui"
 for f in "$top"/src/BaseDatos/*.sql "$here/SqlServer/compat.sql"; do
