@@ -1,4 +1,4 @@
-Namespace Calcular_Ciclo_Periodo
+Namespace Global.Calcular_Ciclo_Periodo
 
     Public Class CicloEscolar
         Public Ciclo As String = ""

@@ -1,4 +1,4 @@
-Namespace Calcular_No_Oportunidad
+Namespace Global.Calcular_No_Oportunidad
 
     ''' <summary>
     ''' The opportunity numbers of one student's subject in one term, from the student's Kardex rows

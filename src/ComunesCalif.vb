@@ -1,4 +1,4 @@
-Namespace ComunesCalif
+Namespace Global.ComunesCalif
 
     ''' <summary>
     ''' Grade formatting shared by the imports. Grades are read and written with a point as the

@@ -1,4 +1,4 @@
-Namespace InformacionDUI
+Namespace Global.InformacionDUI
 
     ''' <summary>
     ''' One kardex record of the DUI: the fields of its kardex DBF.
@@ -26,7 +26,7 @@ Namespace InformacionDUI
             Try
                 Using cliente As New Net.WebClient
                     cliente.Encoding = Text.Encoding.UTF8
-                    texto = cliente.DownloadString(My.Settings.urlDUI & "kardex?entidad=" & Uri.EscapeDataString(facultad) & _
+                    texto = cliente.DownloadString(Global.Importar_DUI_Service.My.Settings.urlDUI & "kardex?entidad=" & Uri.EscapeDataString(facultad) & _
                                                    "&clave_unica=" & Uri.EscapeDataString(clave_unica) & "&ciclo=" & Uri.EscapeDataString(If(ciclo, "")))
                 End Using
             Catch ex As Net.WebException

@@ -86,6 +86,13 @@ Public Class KardexTests
             Assert.Empty(r.Ventanas)
             Assert.Equal({"La clave única debe tener sólo números"}, r.Textos)
         End Using
+
+        Ejecutar("truncate CiclosEscolares")
+        Using r As New Respuestas(), s As New FSeleccionaIndividual_Todos(CONEXION, "PRUEBA", "019")
+            s.Show()
+            Assert.Equal({"Ocurrió un error al buscar el ciclo escolar"}, r.Textos)
+            Assert.False(s.Visible)
+        End Using
     End Sub
 
     <Fact>
