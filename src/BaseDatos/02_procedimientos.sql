@@ -25,27 +25,23 @@ exception when others then
     return -1;
 end $$;
 
-create or replace function Elimina_Datos_INSCRIPCIONES_DUI() returns integer
+-- Empties a staging table: 1 when rows went, 0 when none, -1 on error.
+create or replace function vacia_tabla(tabla text) returns integer
 language plpgsql as $$
 declare n integer;
 begin
-    delete from Inscripciones_DUI;
+    execute format('delete from %I', tabla);
     get diagnostics n = row_count;
     return case when n > 0 then 1 else 0 end;
 exception when others then
     return -1;
 end $$;
 
+create or replace function Elimina_Datos_INSCRIPCIONES_DUI() returns integer
+language sql as $$ select vacia_tabla('inscripciones_dui') $$;
+
 create or replace function Elimina_Datos_Grupos_DUI() returns integer
-language plpgsql as $$
-declare n integer;
-begin
-    delete from GRUPOS_DUI;
-    get diagnostics n = row_count;
-    return case when n > 0 then 1 else 0 end;
-exception when others then
-    return -1;
-end $$;
+language sql as $$ select vacia_tabla('grupos_dui') $$;
 
 create or replace function Actualizar_KARDEX_DUI() returns integer
 language plpgsql as $$
@@ -61,29 +57,26 @@ exception when others then
     return -1;
 end $$;
 
-create or replace function Actualizar_INSCRIPCIONES_DUI() returns integer
+-- Fills the term of a staging table from cic_esc and per_imp: 1 done, 0 empty table, -1 error.
+create or replace function actualiza_termino(tabla text) returns integer
 language plpgsql as $$
+declare hay boolean;
 begin
-    if not exists (select 1 from Inscripciones_DUI) then
+    execute format('select exists (select 1 from %I)', tabla) into hay;
+    if not hay then
         return 0;
     end if;
-    update Inscripciones_DUI set clave_ciclo_escolar = cic_esc, periodo = per_imp;
+    execute format('update %I set clave_ciclo_escolar = cic_esc, periodo = per_imp', tabla);
     return 1;
 exception when others then
     return -1;
 end $$;
 
+create or replace function Actualizar_INSCRIPCIONES_DUI() returns integer
+language sql as $$ select actualiza_termino('inscripciones_dui') $$;
+
 create or replace function Actualizar_GRUPOS_DUI() returns integer
-language plpgsql as $$
-begin
-    if not exists (select 1 from GRUPOS_DUI) then
-        return 0;
-    end if;
-    update GRUPOS_DUI set clave_ciclo_escolar = cic_esc, periodo = per_imp;
-    return 1;
-exception when others then
-    return -1;
-end $$;
+language sql as $$ select actualiza_termino('grupos_dui') $$;
 
 -- The staged kardex rows of one student and/or one term (NULL: all).
 create or replace function kardex_dui_de(p_clave_unica integer, p_ciclo char(9), p_periodo char(2))
