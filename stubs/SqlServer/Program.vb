@@ -31,7 +31,7 @@ Friend Class Tipo
     Public Id As Byte, Largo As Integer, Precision As Byte, Escala As Byte, Nombre As String = ""
     Public ReadOnly Property EsPlp As Boolean
         Get
-            Return Largo = &HFFFF AndAlso (Id = &HA7 OrElse Id = &HAF OrElse Id = &HE7 OrElse Id = &HEF OrElse Id = &HA5 OrElse Id = &HAD)
+            Return Largo = &HFFFF AndAlso (Id = &HA7 OrElse Id = &HAF OrElse Id = &HE7 OrElse Id = &HEF)
         End Get
     End Property
 End Class
@@ -70,16 +70,13 @@ Friend Class Lector
             Case &H1F : t.Largo = 0
             Case &H30, &H32 : t.Largo = 1
             Case &H34 : t.Largo = 2
-            Case &H38, &H3A, &H3B, &H7A : t.Largo = 4
-            Case &H3C, &H3D, &H3E, &H7F : t.Largo = 8
-            Case &H26, &H68, &H6D, &H6E, &H6F, &H24 : t.Largo = UnByte()
+            Case &H38, &H3A, &H3B : t.Largo = 4
+            Case &H3D, &H3E, &H7F : t.Largo = 8
+            Case &H26, &H68, &H6D, &H6F : t.Largo = UnByte()
             Case &H6A, &H6C
                 t.Largo = UnByte() : t.Precision = UnByte() : t.Escala = UnByte()
-            Case &H28
-            Case &H29, &H2A, &H2B : t.Escala = UnByte()
             Case &HA7, &HAF, &HE7, &HEF
                 t.Largo = Corto() : Pos += 5
-            Case &HA5, &HAD : t.Largo = Corto()
             Case Else : Throw New NotSupportedException("Tipo TDS no soportado: " & t.Id)
         End Select
         Return t
@@ -88,8 +85,8 @@ Friend Class Lector
     Function LeerValor(t As Tipo) As Object
         Dim n As Integer
         Select Case t.Id
-            Case &H1F, &H30, &H32, &H34, &H38, &H3A, &H3B, &H7A, &H3C, &H3D, &H3E, &H7F : n = t.Largo
-            Case &HA7, &HAF, &HE7, &HEF, &HA5, &HAD
+            Case &H1F, &H30, &H32, &H34, &H38, &H3A, &H3B, &H3D, &H3E, &H7F : n = t.Largo
+            Case &HA7, &HAF, &HE7, &HEF
                 If t.EsPlp Then
                     Dim total As ULong = BitConverter.ToUInt64(Datos, Pos)
                     Pos += 8
@@ -129,21 +126,8 @@ Friend Class Lector
                 Dim m(11) As Byte
                 Array.Copy(b, 1, m, 0, Math.Min(12, b.Length - 1))
                 Return New Decimal(BitConverter.ToInt32(m, 0), BitConverter.ToInt32(m, 4), BitConverter.ToInt32(m, 8), b(0) = 0, t.Escala)
-            Case &H3C, &H6E, &H7A
-                If b.Length = 4 Then Return BitConverter.ToInt32(b, 0) / 10000D
-                Return ((CLng(BitConverter.ToInt32(b, 0)) << 32) Or BitConverter.ToUInt32(b, 4)) / 10000D
             Case &HA7, &HAF : Return Encoding.GetEncoding(1252).GetString(b)
-            Case &HE7, &HEF : Return Encoding.Unicode.GetString(b)
-            Case &H24 : Return New Guid(b)
-            Case &H28 : Return New DateTime(1, 1, 1).AddDays(b(0) Or (CInt(b(1)) << 8) Or (CInt(b(2)) << 16))
-            Case &H2A
-                Dim tiempo As Long = 0
-                For i As Integer = b.Length - 4 To 0 Step -1
-                    tiempo = (tiempo << 8) Or b(i)
-                Next
-                Dim dias As Integer = b(b.Length - 3) Or (CInt(b(b.Length - 2)) << 8) Or (CInt(b(b.Length - 1)) << 16)
-                Return New DateTime(1, 1, 1).AddDays(dias).AddTicks(tiempo * CLng(Math.Pow(10, 7 - t.Escala)))
-            Case Else : Return b
+            Case Else : Return Encoding.Unicode.GetString(b)
         End Select
     End Function
 End Class
@@ -182,9 +166,7 @@ Friend Class Sesion
                     Case &H6 : Hecho(w, &HFD, &H20, 0)
                     Case Else : Hecho(w, &HFD, 0, 0)
                 End Select
-                Dim respuesta As Byte() = CType(w.BaseStream, MemoryStream).ToArray()
-                If bitacora Then Console.Error.WriteLine("-> " & BitConverter.ToString(respuesta))
-                Enviar(respuesta)
+                Enviar(CType(w.BaseStream, MemoryStream).ToArray())
             Loop
         Catch ex As Exception
             If bitacora Then Console.Error.WriteLine(ex.ToString())
