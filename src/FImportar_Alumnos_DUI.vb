@@ -165,7 +165,7 @@ Public Class FImportar_Alumnos_DUI
                                     ' Both sides go through CLng so keys compare as numbers
                                     ' whatever the column types; "0123" and 123 both become 123.
                                     If CLng(Datos.Tables(1).Rows(i)("clave_unica")) = CLng(Datos.Tables(3).Rows(j)("cve_unica")) Then
-                                        Dim claveMateria As String = ActualizaClaveMateria2(Datos.Tables(3).Rows(j)("cve_mat"), Datos.Tables(3).Rows(j)("cve_unica"), clave_carrera, plan, Datos.Tables(5), Datos.Tables(6))
+                                        Dim claveMateria As String = ActualizaClaveMateria2(CStr(Datos.Tables(3).Rows(j)("cve_mat")).Trim(), Datos.Tables(3).Rows(j)("cve_unica"), clave_carrera, plan, Datos.Tables(5), Datos.Tables(6))
 
                                         If cancelo Then Return False
 

@@ -310,15 +310,14 @@ Public Class FImportar_DUI
 
                     End If
                     'BUSCA SI HA CAMBIADO DE CLAVE DE MATERIA, SI ES CASO LO ACTUALIZA
-                    Dim claveMateria As String = ActualizaClaveMateria(DS_ALUMNOS.Tables(1).Rows(j).Item("cve_mat"), cve_unica, carrera, plan, DS_ALUMNOS.Tables(3), DS_ALUMNOS.Tables(4), kardex_actualizados)
+                    Dim claveMateria As String = ActualizaClaveMateria(CStr(DS_ALUMNOS.Tables(1).Rows(j).Item("cve_mat")).Trim, cve_unica, carrera, plan, DS_ALUMNOS.Tables(3), DS_ALUMNOS.Tables(4), kardex_actualizados)
                     'OBTIENE EL NUMERO DE OPORTUNIDAD
                     Dim Opor_Insertar As Short = Cacular_Numero_Oportunidad_Nueva(cve_unica, claveMateria, DS_ALUMNOS.Tables(1).Rows(j).Item("clave_ciclo_escolar"), DS_ALUMNOS.Tables(1).Rows(j).Item("per_imp"), Me.cadena_conexion, claveTipoExamen, carrera, plan, Act_x_alumno, no_opor, False, Me.parcialesxmateria, tipo_modalidad)
-                    Dim Tipo_Exam_Insertar As Short
-                    ' Tipo_Exam_Insertar is declared inside the loop without an initializer, so VB
-                    ' keeps its value between iterations. When Act_x_alumno exceeds 2, it carries
-                    ' the previous matching row's type (0 on the first).
-                    If Act_x_alumno <= 2 Then
-                        Tipo_Exam_Insertar = claveTipoExamen
+                    Dim Tipo_Exam_Insertar As Short = claveTipoExamen
+                    ' As in ImportaTodos: type 4 rows take the opportunity returned above; every
+                    ' other type takes Act_x_alumno.
+                    If claveTipoExamen <> 4 Then
+                        Opor_Insertar = Act_x_alumno
                     End If
 
                     Application.DoEvents()
@@ -341,8 +340,9 @@ Public Class FImportar_DUI
 
                     ' Arguments go by position: tipo_exam_veces_material lands in tipo_modalidad,
                     ' the 1/0 attendance flag in numero_asistencias, and tipo_modalidad in
-                    ' generacion. A failed insert does not stop the loop; only cve_error changes.
-                    If Inserta_Kardex_BD(DS_ALUMNOS.Tables(1).Rows(j).Item("clave_ciclo_escolar"), DS_ALUMNOS.Tables(1).Rows(j).Item("per_imp"), claveMateria, DS_ALUMNOS.Tables(1).Rows(j).Item("cve_gpo"), Tipo_Exam_Insertar, CInt(DS_ALUMNOS.Tables(1).Rows(j).Item("rpe_sinod")), DS_ALUMNOS.Tables(1).Rows(j).Item("num_acta"), DS_ALUMNOS.Tables(1).Rows(j).Item("fecha_acta"), usuario, Act_x_alumno, cve_error, IIf(DS_ALUMNOS.Tables(1).Rows(j).Item("asistencia") = True, 1, 0), tipo_exam_veces_material, calificacion, edoMateria, cve_unica, carrera, plan, activo_alumno, tipo_modalidad) Then
+                    ' generacion. A failed insert shows its error and does not stop the loop.
+                    If Inserta_Kardex_BD(DS_ALUMNOS.Tables(1).Rows(j).Item("clave_ciclo_escolar"), DS_ALUMNOS.Tables(1).Rows(j).Item("per_imp"), claveMateria, DS_ALUMNOS.Tables(1).Rows(j).Item("cve_gpo"), Tipo_Exam_Insertar, CInt(DS_ALUMNOS.Tables(1).Rows(j).Item("rpe_sinod")), DS_ALUMNOS.Tables(1).Rows(j).Item("num_acta"), DS_ALUMNOS.Tables(1).Rows(j).Item("fecha_acta"), usuario, Opor_Insertar, cve_error, IIf(DS_ALUMNOS.Tables(1).Rows(j).Item("asistencia") = True, 1, 0), tipo_exam_veces_material, calificacion, edoMateria, cve_unica, carrera, plan, activo_alumno, tipo_modalidad) <> INSERCION.BIEN Then
+                        MessageBox.Show(cve_error, "ERROR", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     End If
                     lab_van.Text = j + 1
                     lab_van.Refresh()
@@ -435,7 +435,7 @@ Public Class FImportar_DUI
 
                         End If
                         'BUSCA SI HA CAMBIADO DE CLAVE DE MATERIA, SI ES CASO LO ACTUALIZA
-                        Dim claveMateria As String = ActualizaClaveMateria(DS_ALUMNOS.Tables(1).Rows(j).Item("cve_mat"), DS_ALUMNOS.Tables(0).Rows(i).Item("clave_unica"), carrera, plan, DS_ALUMNOS.Tables(3), DS_ALUMNOS.Tables(4), kardex_actualizados)
+                        Dim claveMateria As String = ActualizaClaveMateria(CStr(DS_ALUMNOS.Tables(1).Rows(j).Item("cve_mat")).Trim, DS_ALUMNOS.Tables(0).Rows(i).Item("clave_unica"), carrera, plan, DS_ALUMNOS.Tables(3), DS_ALUMNOS.Tables(4), kardex_actualizados)
                         'OBTIENE EL NUMERO DE OPORTUNIDAD
                         Dim Calcular_No_Opor As New Calcular_No_Oportunidad.CCalcularNoOportunidad(DS_ALUMNOS.Tables(0).Rows(i).Item("clave_unica"), claveMateria, DS_ALUMNOS.Tables(1).Rows(j).Item("clave_ciclo_escolar"), DS_ALUMNOS.Tables(1).Rows(j).Item("per_imp"), Me.cadena_conexion, claveTipoExamen, carrera, plan, parcialesxmateria)
                         Application.DoEvents()
@@ -461,18 +461,17 @@ Public Class FImportar_DUI
 
                         Application.DoEvents()
                         Dim edoMateria As Char = CStr(DS_ALUMNOS.Tables(1).Rows(j).Item("edo_mat")).Trim
-                        Dim calificacion As String = DS_ALUMNOS.Tables(1).Rows(j).Item("calif_fin")
+                        Dim calificacion As String = CStr(DS_ALUMNOS.Tables(1).Rows(j).Item("calif_fin")).Trim
                         If claveMateria <> CStr(DS_ALUMNOS.Tables(1).Rows(j).Item("cve_mat")).Trim AndAlso Not plan = kardex_actualizados Then
                             tipo_exam_veces_material = 5
                         Else
                             tipo_exam_veces_material = 4
                         End If
-                        ' calificacion.Trim is an expression, so VB passes a temporary. The state
-                        ' is updated, but calificacion itself is not rewritten here, unlike in
-                        ' ImportarUno.
-                        Ajusta_Datos_Excepcion(CStr(DS_ALUMNOS.Tables(1).Rows(j).Item("cve_ent")).Trim, plan, edoMateria, calificacion.Trim)
+                        ' As in ImportarUno, both the state and the grade are rewritten.
+                        Ajusta_Datos_Excepcion(CStr(DS_ALUMNOS.Tables(1).Rows(j).Item("cve_ent")).Trim, plan, edoMateria, calificacion)
 
-                        If Inserta_Kardex_BD(DS_ALUMNOS.Tables(1).Rows(j).Item("clave_ciclo_escolar"), DS_ALUMNOS.Tables(1).Rows(j).Item("per_imp"), claveMateria, DS_ALUMNOS.Tables(1).Rows(j).Item("cve_gpo"), Tipo_Exam_Insertar, CInt(DS_ALUMNOS.Tables(1).Rows(j).Item("rpe_sinod")), DS_ALUMNOS.Tables(1).Rows(j).Item("num_acta"), DS_ALUMNOS.Tables(1).Rows(j).Item("fecha_acta"), usuario, Opor_Insertar, cve_error, IIf(DS_ALUMNOS.Tables(1).Rows(j).Item("asistencia") = True, 1, 0), tipo_exam_veces_material, calificacion, edoMateria, DS_ALUMNOS.Tables(0).Rows(i).Item("clave_unica"), carrera, plan, activo_alumno, DS_ALUMNOS.Tables(0).Rows(i).Item("generacion")) Then
+                        If Inserta_Kardex_BD(DS_ALUMNOS.Tables(1).Rows(j).Item("clave_ciclo_escolar"), DS_ALUMNOS.Tables(1).Rows(j).Item("per_imp"), claveMateria, DS_ALUMNOS.Tables(1).Rows(j).Item("cve_gpo"), Tipo_Exam_Insertar, CInt(DS_ALUMNOS.Tables(1).Rows(j).Item("rpe_sinod")), DS_ALUMNOS.Tables(1).Rows(j).Item("num_acta"), DS_ALUMNOS.Tables(1).Rows(j).Item("fecha_acta"), usuario, Opor_Insertar, cve_error, IIf(DS_ALUMNOS.Tables(1).Rows(j).Item("asistencia") = True, 1, 0), tipo_exam_veces_material, calificacion, edoMateria, DS_ALUMNOS.Tables(0).Rows(i).Item("clave_unica"), carrera, plan, activo_alumno, DS_ALUMNOS.Tables(0).Rows(i).Item("generacion")) <> INSERCION.BIEN Then
+                            MessageBox.Show(cve_error, "ERROR", MessageBoxButtons.OK, MessageBoxIcon.Error)
                         End If
 
                         Application.DoEvents()
@@ -544,12 +543,13 @@ Public Class FImportar_DUI
     ''' <summary>
     ''' String values for Int parameters are converted when the command runs; a non-numeric one
     ''' throws and the row ends as EXTRAMAL. The sizes given for Int parameters have no effect.
-    ''' Returns BIEN for 1 and MAL for -1. Every other path returns EXTRAMAL, and errorr ends as the
-    ''' fixed connection message even after an exception set it.
+    ''' Returns BIEN for 1 and MAL for -1. Every other path returns EXTRAMAL; errorr then holds the
+    ''' exception's text, or the fixed connection message when there was none.
     ''' </summary>
     Private Function Inserta_Kardex_BD(ByVal clave_ciclo_escolar As String, ByVal periodo As String, ByVal clave_materia As String, ByVal clave_grupo As String, ByVal tipo_examen As Short, ByVal rpe_profesor As String, ByVal no_acta As String, ByVal fecha_acta As String, ByVal modifico As String, ByVal no_oportunidad As Short, ByRef errorr As String, ByVal numero_asistencias As Short, ByVal tipo_modalidad As Short, ByVal calificacion As String, ByVal edo_materia As String, ByVal clave_unica As String, ByVal carrera As String, ByVal plan As Short, ByVal activo As Short, ByVal generacion As Short) As INSERCION
         Dim dataadapter_SQL As New System.Data.SqlClient.SqlDataAdapter("Inserta_kardex_para_dui2", sqlconexion)
         Dim dt_matriculas As DataTable = Nothing
+        errorr = ""
         Try
             With dataadapter_SQL
                 .SelectCommand.CommandType = CommandType.StoredProcedure
@@ -635,6 +635,7 @@ Public Class FImportar_DUI
                 Return INSERCION.BIEN
 
             ElseIf dt_matriculas IsNot Nothing AndAlso dt_matriculas.Rows.Count > 0 AndAlso dt_matriculas.Rows(0).Item(0) = -1 Then
+                errorr = "Ocurrió un error al insertar en KARDEX"
                 Return INSERCION.MAL
 
             End If
@@ -645,7 +646,7 @@ Public Class FImportar_DUI
             sqlconexion.Close()
         End If
         dataadapter_SQL.Dispose()
-        errorr = "NO se pudo conectar al SERVIDOR"
+        If errorr = "" Then errorr = "NO se pudo conectar al SERVIDOR"
         Application.DoEvents()
         Return INSERCION.EXTRAMAL
 
@@ -750,9 +751,9 @@ Public Class FImportar_DUI
         End If
     End Sub
     ''' <summary>
-    ''' Returns Nothing both when every RPE exists (after the notice) and when the query fails. The
-    ''' caller reads Nothing as "no unknown RPEs" and goes on. Rows set to 0 earlier appear here
-    ''' unless Profesores has an RPE 0.
+    ''' Returns Nothing both when every RPE exists (after the notice) and when the query fails. A
+    ''' failed query also sets cancelo, so the caller stops instead of reading Nothing as "no
+    ''' unknown RPEs". Rows set to 0 earlier appear here unless Profesores has an RPE 0.
     ''' </summary>
     Private Function Consulta_RPES_que_NO_Existen_TE(ByVal claveUnica As String) As DataTable
         Dim str_DT_rpe_no_existen As String = ""
@@ -791,6 +792,7 @@ Public Class FImportar_DUI
             End If
         Catch ex As Exception
             MessageBox.Show("Ocurrió un error. Al realizar la consulta KARDEX DUI", "ERROR", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            cancelo = True
         End Try
         If sqlconexion.State = ConnectionState.Open Then
             sqlconexion.Close()
@@ -1102,8 +1104,8 @@ Public Class FImportar_DUI
         End If
     End Sub
     ''' <summary>
-    ''' Only OwnedForms(0) is examined: the loop returns on its first pass whether or not the name
-    ''' matches. Returns True only when the form owns nothing.
+    ''' Closes the first owned window named nombre_form. Returns True only when the form owns
+    ''' nothing.
     ''' </summary>
     Private Function Cerrar_Dialogo(ByVal nombre_form As String, ByVal texto As String) As Boolean
         If OwnedForms IsNot Nothing AndAlso OwnedForms.Length > 0 Then
@@ -1113,7 +1115,6 @@ Public Class FImportar_DUI
                     OwnedForms(i).Close()
                     Return False
                 End If
-                Return False
             Next i
         End If
         Return True
@@ -1621,7 +1622,7 @@ Public Class FImportar_DUI
             If calificacion.ToUpper.Trim = "NP" OrElse calificacion.ToUpper.Trim = "SD" OrElse calificacion.ToUpper.Trim = "AC" OrElse calificacion.ToUpper.Trim = "NA" Then
                 calificacion = calificacion.ToUpper.Trim
             Else
-                If calificacion.IndexOf(" ") <> 0 Then
+                If calificacion.IndexOf(" ") <> -1 Then
                     calificacion = calificacion.Replace(" ", "")
                 End If
 

@@ -28,8 +28,8 @@ Public Class FImportar_Grupos_DUI
     Dim clave_ciclo_escolar As String = ""
     Dim periodo As String = ""
     ''' <summary>
-    ''' Holds the GRUPOS values built by Valida_Salon_vs_Horario. It stays Nothing until the first
-    ''' entry is added.
+    ''' Holds the GRUPOS values built by Valida_Salon_vs_Horario. Each run empties it before the
+    ''' first entry is added.
     ''' </summary>
     Dim lgrupos As ArrayList
 
@@ -165,7 +165,7 @@ Public Class FImportar_Grupos_DUI
 
             If cancelo = True Then : Return False : Exit Function : End If
             ' Nothing here means either that every teacher exists or that the query failed after
-            ' showing its message. Both cases go on to the next step.
+            ' showing its message; a failed query also set cancelo, which stops the run below.
             If DT_RPES_NO_Existen_SQL IsNot Nothing AndAlso DT_RPES_NO_Existen_SQL.Rows.Count > 0 Then
 
                 formap = New RPES                                           'duplicamos el Registro para pasarlo como parametro } 
@@ -246,6 +246,7 @@ Public Class FImportar_Grupos_DUI
                     Dim DTraee As DataTable = Consulta_GRUPOS_DUI_BD(clave_carrera_materia)
                     Dim g As New GRUPOS          'variable para insertar los GRUPOS
                     Dim berror As Boolean = False
+                    lgrupos = Nothing
 
                     If cancelo = True Then : Return False : Exit Function : End If
                     If DTraee IsNot Nothing AndAlso DTraee.Rows.Count > 0 Then
@@ -254,8 +255,8 @@ Public Class FImportar_Grupos_DUI
                         For v As Short = 0 To CType(DTraee.Rows.Count - 1, Short)
                             If cancelo = True Then : Return False : Exit Function : End If
                             berror = False
-                            ' lgrupos is shared by all rows, so entries from later rows can merge
-                            ' into entries from earlier rows.
+                            ' lgrupos is shared by all rows of this run, so entries from later rows
+                            ' can merge into entries from earlier rows.
                             lgrupos = Valida_Salon_vs_Horario(DTraee.Rows(v), lgrupos, berror)
 
                             If cancelo = True Then : Return False : Exit Function : End If
@@ -286,8 +287,9 @@ Public Class FImportar_Grupos_DUI
                         Application.DoEvents()                                  'para efecto visual durante el proceso
                         If cancelo = True Then : Return False : Exit Function : End If
                         ' The term's existing English groups are deleted only here, after all
-                        ' parsing has succeeded. Any earlier failure leaves them untouched.
-                        Eliminar_Ingles_ProfesoresMateriasHorario_BD()
+                        ' parsing has succeeded. Any earlier failure leaves them untouched, and a
+                        ' failed deletion stops the run before anything is inserted.
+                        If Eliminar_Ingles_ProfesoresMateriasHorario_BD() Is Nothing Then Return False
                         Application.DoEvents()                                  'para efecto visual durante el proceso
                         If cancelo = True Then : Return False : Exit Function : End If
 
@@ -314,7 +316,9 @@ Public Class FImportar_Grupos_DUI
                             lab_van.Text = a + 1
                             lab_van.Refresh()
                             Application.DoEvents()                                  'para efecto visual durante el proceso
-                            If cancelo = True Then : Return False : Exit Function : End If
+                            ' A cancel from here on clears the term's English groups, as a failed
+                            ' insert does below, so the term is not left half imported.
+                            If cancelo = True Then : Eliminar_Ingles_ProfesoresMateriasHorario_BD() : Return False : End If
                             If Insertar_GruposMateriasHorario_BD(lgrupos.Item(a), mensaje_error, clave_carrera_materia, firma) <> INSERCION.BIEN Then
                                 MessageBox.Show(mensaje_error, "ERROR", MessageBoxButtons.OK, MessageBoxIcon.Error)
                                 ' Clears the term's English groups again, including the entries
@@ -331,7 +335,7 @@ Public Class FImportar_Grupos_DUI
                                 Exit Function
                             End If
                             Application.DoEvents()                                  'para efecto visual durante el proceso
-                            If cancelo = True Then : Return False : Exit Function : End If
+                            If cancelo = True Then : Eliminar_Ingles_ProfesoresMateriasHorario_BD() : Return False : End If
                         Next
                     End If
                     Application.DoEvents()
@@ -383,7 +387,7 @@ Public Class FImportar_Grupos_DUI
 
     ''' <summary>
     ''' Runs Elimina_Ingles_ProfesoresMateriasHorario2 for the current cycle and period, and shows
-    ''' -1 or -2 as errors. Callers ignore the returned DataSet.
+    ''' -1 or -2 as errors. Returns Nothing when the deletion did not succeed.
     ''' </summary>
     Private Function Eliminar_Ingles_ProfesoresMateriasHorario_BD() As DataSet
 
@@ -469,7 +473,8 @@ Public Class FImportar_Grupos_DUI
     End Sub
     ''' <summary>
     ''' Lists each teacher code in GRUPOS_DUI that has no Profesores row, once per code because of
-    ''' DISTINCT. Returns Nothing when none is missing or the query fails.
+    ''' DISTINCT. Returns Nothing when none is missing or the query fails; a failed query also sets
+    ''' cancelo.
     ''' </summary>
     Private Function Consulta_RPES_que_NO_Existen_TE() As DataTable
 
@@ -501,6 +506,7 @@ Public Class FImportar_Grupos_DUI
             'Este bloque se ejecuta en caso de haber un error}
             'se muestra un mensaje y cerramos la conexion y liberamos el adaptador}
             MessageBox.Show("Ocurrió un error. Al realizar la consulta", "ERROR", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            cancelo = True
         End Try
         If sqlconexion.State = ConnectionState.Open Then : sqlconexion.Close() : End If
         DA.Dispose()
@@ -1176,8 +1182,8 @@ Public Class FImportar_Grupos_DUI
         End Try
         If sqlconexion.State = ConnectionState.Open Then : sqlconexion.Close() : End If
         DA.Dispose()
-        ' Every path that reaches here reports this message, whatever happened above.
-        errore = "NO se pudo conectar al SERVIDOR"
+        ' Every path that reaches here without an exception's text reports this message.
+        If errore = "" Then errore = "NO se pudo conectar al SERVIDOR"
         Application.DoEvents()
         Return INSERCION.EXTRAMAL
     End Function
@@ -1235,8 +1241,6 @@ Public Class FImportar_Grupos_DUI
                 If Me.OwnedForms(i).Name = nombre_form Then
                     Me.OwnedForms(i).TopMost = False
                     Me.OwnedForms(i).Close()
-                    Return False
-                Else
                     Return False
                 End If
             Next

@@ -32,16 +32,16 @@ Module MComun
             DA.Fill(DT)
             sqlconexion.Close()
 
-            ' The result holds one line per unregistered cycle, or an empty string when all exist
-            ' or the query fails.
+            ' The result holds one line per unregistered cycle and period, or an empty string when
+            ' all exist or the query fails.
             If DT IsNot Nothing AndAlso DT.Rows.Count > 0 Then
 
                 ' A Short index limits the loop to 32767 rows.
                 For ind As Short = 0 To DT.Rows.Count - 1
                     If msg = "" Then
-                        msg = DT.Rows(ind)(0)
+                        msg = DT.Rows(ind)(0) & " " & DT.Rows(ind)(1)
                     Else
-                        msg += vbNewLine & DT.Rows(ind)(0)
+                        msg += vbNewLine & DT.Rows(ind)(0) & " " & DT.Rows(ind)(1)
                     End If
                 Next
             End If

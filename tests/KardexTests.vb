@@ -12,16 +12,16 @@ Public Class KardexTests
     ''' <summary>Student 200001 of ABC plan 1; an English row of the earlier term and one of this term.</summary>
     Private Shared Sub Alumno()
         BaseLimpia()
-        Ejecutar("insert into Alumnos_Carreras values (200001, 'ABC', 1, 'L', true, 2020); insert into Materias_Plan values ('ABC', 1, 75501), ('ABC', 1, 75502); " &
+        Ejecutar("insert into Alumnos_Carreras values (200001, 'ABC', 1, 'L', true, 2020); insert into Materias_Plan values ('ABC', 1, 75501), ('ABC', 1, 75502), ('ABC', 1, 1001); " &
                  "insert into Kardex (clave_unica, clave_ciclo_escolar, periodo, clave_materia, tipo_examen, calificacion, edo_materia, numero_oportunidad) values " &
                  "(200001, '2025-2026', '02', 75501, 1, '5', 'R', 1), (200001, '2026-2027', '01', 75501, 1, 'VIEJ', 'A', 1)")
     End Sub
 
-    Private Shared Function Importar(ByVal ciclo As String, ByVal periodo As String, ByVal r As Respuestas, ByVal ParamArray filas As String()()) As Boolean
-        Using f As New FImportar_DUI(CONEXION, "PRUEBA", "019", "", ciclo, periodo)
+    Private Shared Function Importar(ByVal entidad As String, ByVal ciclo As String, ByVal periodo As String, ByVal r As Respuestas, ByVal ParamArray filas As String()()) As Boolean
+        Using f As New FImportar_DUI(CONEXION, "PRUEBA", entidad, "", ciclo, periodo)
             f.Show()
             Asignar(f, "strArchivo_Origen", EscribirDbf("kardex", CAMPOS, filas))
-            Return f.Inicia_Importacion("", "019", ciclo, False)
+            Return f.Inicia_Importacion("", entidad, ciclo, False)
         End Using
     End Function
 
@@ -29,33 +29,36 @@ Public Class KardexTests
     Public Sub Todos_los_alumnos_del_DBF_llegan_a_Kardex()
         Alumno()
         Using r As New Respuestas()
-            Assert.True(Importar("", "", r, Fila("75501", "2026-2027", "01", "OR", "8.5"), Fila("75501", "2026-2027", "01", "EU", "9")))
+            Assert.True(Importar("019", "", "", r, Fila("75501", "2026-2027", "01", "OR", "8.5"), Fila("75501", "2026-2027", "01", "EU", "9"), Fila("1001", "2026-2027", "01", "OR", "AC")))
         End Using
 
-        Dim dt As DataTable = Consultar("select clave_ciclo_escolar, tipo_examen, numero_oportunidad, rtrim(calificacion), edo_materia, rpe_profesor, modifico from Kardex order by clave_ciclo_escolar, tipo_examen")
-        Assert.Equal(3, dt.Rows.Count)
-        Assert.Equal({"2026-2027", 1, 2, "8.5", "A", 101, "PRUEBA"}, dt.Rows(1).ItemArray)
-        Assert.Equal({"2026-2027", 4, 3, "9", "A", 101, "PRUEBA"}, dt.Rows(2).ItemArray)
+        ' The grade is rounded as in the single-student import; the four-digit key stays a plain subject (4).
+        Dim dt As DataTable = Consultar("select clave_ciclo_escolar, tipo_examen, numero_oportunidad, rtrim(calificacion), edo_materia, rpe_profesor, modifico, tipo_modalidad from Kardex order by clave_ciclo_escolar, tipo_examen, clave_materia")
+        Assert.Equal(4, dt.Rows.Count)
+        Assert.Equal({"2026-2027", 1, 1, "AC", "A", 101, "PRUEBA", 4}, dt.Rows(1).ItemArray)
+        Assert.Equal({"2026-2027", 1, 2, "9", "A", 101, "PRUEBA", 4}, dt.Rows(2).ItemArray)
+        Assert.Equal({"2026-2027", 4, 3, "9", "A", 101, "PRUEBA", 4}, dt.Rows(3).ItemArray)
     End Sub
 
     <Fact>
     Public Sub Por_semestre_solo_cambia_ese_semestre()
         Alumno()
         Using r As New Respuestas()
-            Assert.True(Importar("2026-2027", "01", r, Fila("75501", "2026-2027", "01", "OR", "8"), Fila("75501", "2025-2026", "02", "OR", "7")))
+            Assert.True(Importar("018", "2026-2027", "01", r, Fila("75501", "2026-2027", "01", "OR", "8"), Fila("75501", "2025-2026", "02", "OR", "7")))
         End Using
 
+        ' Entity 018 (CONTADURIA) stores its grades as dd.d.
         Dim dt As DataTable = Consultar("select clave_ciclo_escolar, rtrim(calificacion) from Kardex order by clave_ciclo_escolar")
         Assert.Equal(2, dt.Rows.Count)
         Assert.Equal({"2025-2026", "5"}, dt.Rows(0).ItemArray)
-        Assert.Equal({"2026-2027", "8"}, dt.Rows(1).ItemArray)
+        Assert.Equal({"2026-2027", "08.0"}, dt.Rows(1).ItemArray)
     End Sub
 
     <Fact>
     Public Sub Un_ciclo_que_no_esta_en_CiclosEscolares_detiene_la_importacion()
         Alumno()
         Using r As New Respuestas()
-            Assert.False(Importar("", "", r, Fila("75501", "2030-2031", "01", "OR", "8")))
+            Assert.False(Importar("019", "", "", r, Fila("75501", "2030-2031", "01", "OR", "8")))
             Assert.Contains(r.Textos, Function(t) t.Contains("Es necesario registrar los siguientes ciclos escolares") AndAlso t.Contains("2030-2031"))
         End Using
         Assert.Equal(2, Consultar("select * from Kardex").Rows.Count)
