@@ -103,8 +103,7 @@ Public Class FImportar_Alumnos_DUI
                     Application.DoEvents()
                     If cancelo Then Return False
 
-                    Dim clave_materia As String = ""
-                    Dim grupo, Cupo As Short
+                    Dim grupo As Short
                     Dim oportunidad_deinscripcion As Short
                     Dim tipo_modalidad As Short 'tipo de inscripcion (RECURSA, NUEVO, NUEVO MODALIDAD SEMIESCOLARIZADO, RECUSA MODALIDAD SEMIESCOLARIZADO)
                     Dim clave_carrera As String = ""
@@ -112,7 +111,6 @@ Public Class FImportar_Alumnos_DUI
                     Dim lalumnos_verificado As New ArrayList()
                     Dim lalumnos_error As ArrayList = Nothing
                     Dim clave_errore As Short = 0, generacio As Short = 0
-                    Dim ciclo_inscribir As String = ""
                     Dim clave_carrera_materia As String = ""
 
                     If Datos IsNot Nothing Then
@@ -1113,13 +1111,10 @@ Public Class FImportar_Alumnos_DUI
     ''' </summary>
     Private Function ActualizaClaveMateria2(ByVal claveMateria As String, ByVal cve_unica As String, ByVal carrera As String, ByVal plan As Short, ByVal DT_MateriasPlan As DataTable, ByVal DT_MateriasRev As DataTable) As String
 
-        Dim externo As Boolean = False
-
         ' Short counters: a DT_MateriasPlan or DT_MateriasRev with more than 32,768 rows throws
         ' OverflowException.
         For i As Short = 0 To DT_MateriasPlan.Rows.Count - 1
             If DT_MateriasPlan.Rows(i)("clave_plan_estudios") = plan AndAlso DT_MateriasPlan.Rows(i)("clave_carrera") = carrera AndAlso DT_MateriasPlan.Rows(i)("clave_materia") = claveMateria Then
-                externo = True
                 Return claveMateria
             End If
         Next
@@ -1128,17 +1123,13 @@ Public Class FImportar_Alumnos_DUI
         ' only rows whose clave_plan_estudios is 0.
         Dim planNuevo As Short = 0
 
-        If externo = False Then
-
-            For j As Short = 0 To DT_MateriasPlan.Rows.Count - 1
-                If DT_MateriasPlan.Rows(j)("clave_plan_estudios") <> plan AndAlso DT_MateriasPlan.Rows(j)("clave_carrera") = carrera AndAlso DT_MateriasPlan.Rows(j)("clave_materia") = claveMateria Then
-                    planNuevo = DT_MateriasPlan.Rows(j)("clave_plan_estudios")
-                    plan = planNuevo
-                    Exit For
-                End If
-            Next
-
-        End If
+        For j As Short = 0 To DT_MateriasPlan.Rows.Count - 1
+            If DT_MateriasPlan.Rows(j)("clave_plan_estudios") <> plan AndAlso DT_MateriasPlan.Rows(j)("clave_carrera") = carrera AndAlso DT_MateriasPlan.Rows(j)("clave_materia") = claveMateria Then
+                planNuevo = DT_MateriasPlan.Rows(j)("clave_plan_estudios")
+                plan = planNuevo
+                Exit For
+            End If
+        Next
 
         For iss As Short = 0 To DT_MateriasRev.Rows.Count - 1
             If DT_MateriasRev.Rows(iss)("clave_carrera") = carrera AndAlso DT_MateriasRev.Rows(iss)("clave_materia") = claveMateria AndAlso DT_MateriasRev.Rows(iss)("clave_plan_estudios") = planNuevo Then

@@ -180,16 +180,6 @@ Public Class FImportar_DUI
                 If cancelo Then
                     Return False
                 End If
-                Dim cve_error As String = ""
-                Dim inserto As INSERCION
-                Dim copiar_x_alumno As Short = 0
-                Dim Act_x_alumno As Short = 0
-                Dim no_opor As Short = 0
-                Dim num_asistencias As Short = 0
-                Dim edo_materia As String = ""
-                Dim plan As Short = 0
-                Dim activo_alumno As Short = 0
-                Dim alumnos_verificados As New ArrayList
                 If DS_ARCHIVOS_DBF IsNot Nothing Then
                     Application.DoEvents()
                     ' A non-empty clave_unica imports only that student, even if the DataSet holds
@@ -249,16 +239,11 @@ Public Class FImportar_DUI
     ''' cve_unica. If none matches, carrera stays "" and the import stops with a message.
     ''' </summary>
     Private Function ImportarUno(ByVal DS_ALUMNOS As DataSet, ByVal cve_unica As String) As Boolean
-        Dim alumnos_verificados As New ArrayList
         Dim carrera As String = ""
         Dim plan As Short = 0
         Dim cve_error As String = ""
-        Dim tipo_exam As Short
-        Dim inserto As INSERCION
-        Dim copiar_x_alumno As Short = 0
         Dim Act_x_alumno As Short = 0
         Dim no_opor As Short = 0
-        Dim num_asistencias As Short = 0
         Dim activo_alumno As Short = 0
         Dim tipo_modalidad As Short
         Dim tipo_exam_veces_material As Short = 4
@@ -374,15 +359,10 @@ Public Class FImportar_DUI
         Dim carrera As String = ""
         Dim plan As Short = 0
         Dim cve_error As String = ""
-        Dim tipo_exam As Short
-        Dim inserto As INSERCION
-        Dim copiar_x_alumno As Short = 0
         Dim Act_x_alumno As Short = 0
         Dim no_opor As Short = 0
-        Dim num_asistencias As Short = 0
         Dim edo_materia As String = ""
         Dim activo_alumno As Short = 0
-        Dim tipo_modalidad As Short
         Dim tipo_exam_veces_material As Short = 4
 
         lab_son.Text = DS_ALUMNOS.Tables(0).Rows.Count
@@ -553,10 +533,8 @@ Public Class FImportar_DUI
         Try
             With dataadapter_SQL
                 .SelectCommand.CommandType = CommandType.StoredProcedure
-                Dim cve_unica As String = clave_unica
-
                 .SelectCommand.Parameters.Add("@clave_unica", SqlDbType.Int, 7)
-                .SelectCommand.Parameters("@clave_unica").Value = cve_unica
+                .SelectCommand.Parameters("@clave_unica").Value = clave_unica
 
                 .SelectCommand.Parameters.Add("@ciclo", SqlDbType.Char, 9)
                 .SelectCommand.Parameters("@ciclo").Value = clave_ciclo_escolar
@@ -1332,9 +1310,6 @@ Public Class FImportar_DUI
                     End If
                     MessageBox.Show(ErrorMsg, "ERROR", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Else
-                    For Each kvp As List(Of InformacionDUI.Registro) In matriculaInscritosDUI.Values
-
-                    Next
                     Return True
                 End If
 
@@ -1517,7 +1492,7 @@ Public Class FImportar_DUI
     Private Function Calificacion_Numerica_Estado_Materia(ByVal calificacion As String, ByRef estado_materia As Char) As Boolean
         Try
             Dim cal_numerica As Double = CDbl(calificacion)
-            If CDbl(calificacion) >= 6 Then
+            If cal_numerica >= 6 Then
                 estado_materia = "A"c
             Else
                 estado_materia = "R"c
@@ -1711,7 +1686,6 @@ Public Class FImportar_DUI
     Private Function Compara_Campos_SQL_vs_DBF(ByVal tabla As String, ByVal DT As DataTable, ByRef sqlconexion As System.Data.SqlClient.SqlConnection) As ArrayList
         Dim DT_Estruct_SQL As DataTable = MComun.ObtenerColumnas_Tabla_SQL(tabla, sqlconexion)
         Dim list_campos_dbf As ArrayList = MComun.ConstruirlCamposDBF(DT)
-        Dim j As Short = 0
         Dim concidencia_campos As Boolean = False
         Dim lista_campos_faltantes As New ArrayList
 

@@ -244,7 +244,6 @@ Public Class FImportar_Grupos_DUI
                     ' Fills clave_carrera_materia from the procedure's second result set; the
                     ' value is passed to every insert.
                     Dim DTraee As DataTable = Consulta_GRUPOS_DUI_BD(clave_carrera_materia)
-                    Dim g As New GRUPOS          'variable para insertar los GRUPOS
                     Dim berror As Boolean = False
                     lgrupos = Nothing
 
@@ -293,14 +292,6 @@ Public Class FImportar_Grupos_DUI
                         Application.DoEvents()                                  'para efecto visual durante el proceso
                         If cancelo = True Then : Return False : Exit Function : End If
 
-                        Dim clave_carrera As String = ""            'variable donde regresamos clave de la carrera
-                        Dim plan As Short = 0                       'variables donde regresamos el plan de estudios
-
-                        Dim salon As Short = 0
-                        Dim permitido As Short = 0
-                        Dim clave_grupo_materia As String = ""
-                        Dim CONT As Short = 0
-                        Dim claves_unicas As ArrayList = New ArrayList
                         Application.DoEvents()
                         ' The total is the number of merged entries, not the number of DBF rows.
                         lab_son.Text = lgrupos.Count
@@ -952,7 +943,6 @@ Public Class FImportar_Grupos_DUI
             Dim conta2 As Short = 0
             ' Position 1 is the first token pair, and c goes up by one per pair.
             Dim c As Short = 1                                  '' condicional para ver que dia es el que se esta insertando
-            Dim clave_grupo_materia As String = ""
             tmp_salon = tmp_salon.Trim
             tmp_horario = tmp_horario.Trim
 
@@ -1016,7 +1006,6 @@ Public Class FImportar_Grupos_DUI
     ''' </summary>
     Private Function Insertar_lGrupos(ByVal lgrupos As ArrayList, ByVal tmp_salon As String, ByVal tmp_horario As String, ByVal id As Long, ByVal row As DataRow, ByVal dia As Short) As ArrayList
 
-        Dim fue As Boolean = False
         If lgrupos Is Nothing OrElse lgrupos.Count = 0 Then
             lgrupos = New ArrayList
             ' CShort requires the capacity to fit in a Short (up to 32767). A non-numeric
@@ -1045,8 +1034,7 @@ Public Class FImportar_Grupos_DUI
                     Return lgrupos
                 End If
             Next
-            If fue = False Then
-                lgrupos.Add(New GRUPOS(id, _
+            lgrupos.Add(New GRUPOS(id, _
                                    tmp_salon, _
                                    Regresa_Horai(tmp_horario), _
                                    Regresa_Horaf(tmp_horario), _
@@ -1055,7 +1043,6 @@ Public Class FImportar_Grupos_DUI
                                    CShort(row("capacidad")), _
                                    CStr(CLng(row("cve_mat"))), _
                                    CStr(dia)))
-            End If
         End If
         Return lgrupos
     End Function
@@ -1192,10 +1179,8 @@ Public Class FImportar_Grupos_DUI
 
         Dim hora_inicio As Decimal = 0.0
         Dim hora_fin As Decimal = 0.0
-        Dim cont As Short = 0
         Dim g As GRUPOS
         For l As Short = 0 To CType(lgrupos.Count - 1, Short)
-            cont = 0
             g = lgrupos.Item(l)
             ' Hours stay in hh.mm form, with minutes as hundredths. 07:00 to 11:30 gives 11.30 -
             ' 7.00 = 4.30, which is over 4. 08:30 to 12:20 gives 3.90, which is not.
@@ -1561,7 +1546,6 @@ Public Class FImportar_Grupos_DUI
         Dim caracteres As String
         Dim DT_Campos As DataTable
         Dim arch_campos As FileStream
-        Dim pruebita As String = "C:\Users\usuario_ejemplo\Documents\dui\cpod015.dbf"
 
         DT_Campos = New DataTable
         arch_campos = File.OpenRead(archivo)
@@ -1629,7 +1613,6 @@ Public Class FImportar_Grupos_DUI
         Dim lcampDBF As ArrayList = MComun.ConstruirlCamposDBF(DT)  'obtenemos los nombres de los campos del DBF
 
 
-        Dim w As Short = 0
         Dim existio As Boolean = False
 
         Dim lcampFaltantes As New ArrayList
