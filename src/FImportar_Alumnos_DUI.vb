@@ -810,7 +810,7 @@ Public Class FImportar_Alumnos_DUI
         ' Example: a 1,200-row file with 50 leftover rows would count 1,250 and fail.
         If Elimina_Datos_Inscripciones_DUI_BD() Then
             Dim dt_DBF As DataTable = Importar_DBF_SQL()
-            Dim copiar As Long = Nothing
+            Dim copiar As Long = 0
 
             If Copiar_DT_SQL(dt_DBF, copiar) Then
                 If Verificar_Archivos_Copiados_TE(copiar) Then
@@ -958,8 +958,7 @@ Public Class FImportar_Alumnos_DUI
     '           Cuenta los datos ke hay en la tabla de insceipiones dul, y los compara con el numero de datos ke quiero copiar
     ' ---------------------------------------------------------------------------------------------------------------------------
     Private Function Verificar_Archivos_Copiados_TE(ByVal copiar As Long) As Boolean
-        ' Nothing assigned to a Long is 0.
-        Dim copiados As Long = Nothing
+        Dim copiados As Long = 0
         Dim dataadapter As New SqlClient.SqlDataAdapter("select count(*) from Inscripciones_DUI", sqlconexion)
         dataadapter.SelectCommand.CommandType = CommandType.Text
         Try

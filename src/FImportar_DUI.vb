@@ -1380,7 +1380,7 @@ Public Class FImportar_DUI
             sqlconexion.Close()
         End If
         If copiar <> cuantos Then
-            MessageBox.Show("NO coinciden los registros a Copiar" & vbNewLine & vbNewLine & "A copiar : " & CStr(copiar) & "   Copiados: " & cuantos.ToString)
+            MessageBox.Show("NO coinciden los registros a Copiar" & vbNewLine & vbNewLine & "A copiar : " & copiar & "   Copiados: " & cuantos.ToString)
             Application.DoEvents()
             Return False
         Else
@@ -1690,9 +1690,9 @@ Public Class FImportar_DUI
         Dim lista_campos_faltantes As New ArrayList
 
         If DT_Estruct_SQL IsNot Nothing AndAlso DT_Estruct_SQL.Rows.Count > 0 AndAlso list_campos_dbf IsNot Nothing AndAlso list_campos_dbf.Count > 0 Then
-            Dim campo As MComun.CAMPOS = New MComun.CAMPOS
+            Dim campo As MComun.CAMPOS
             For i As Short = 0 To list_campos_dbf.Count - 1
-                campo = CType(list_campos_dbf.Item(i), MComun.CAMPOS)
+                campo = list_campos_dbf.Item(i)
                 For s As Short = 0 To DT_Estruct_SQL.Rows.Count - 1
                     'SI ENCUENTRA CAMPO, ENTONCES VERIFICA TIPO DE CAMPO, PARA SER RENGLON INVALIDO
                     If CStr(DT_Estruct_SQL.Rows(s).Item("columna")).Trim.ToUpper = campo.nombre.ToUpper Then

@@ -251,7 +251,7 @@ Public Class FImportar_Grupos_DUI
                     If DTraee IsNot Nothing AndAlso DTraee.Rows.Count > 0 Then
 
                         ' The Short loop counter limits this step to 32767 rows.
-                        For v As Short = 0 To CType(DTraee.Rows.Count - 1, Short)
+                        For v As Short = 0 To DTraee.Rows.Count - 1
                             If cancelo = True Then : Return False : Exit Function : End If
                             berror = False
                             ' lgrupos is shared by all rows of this run, so entries from later rows
@@ -444,7 +444,7 @@ Public Class FImportar_Grupos_DUI
 
 
         If DT_Alumnos_2_Registros IsNot Nothing AndAlso DT_Alumnos_2_Registros.Rows.Count > 0 Then
-            For k As Short = 0 To CType(DT_Alumnos_2_Registros.Rows.Count - 1, Short)
+            For k As Short = 0 To DT_Alumnos_2_Registros.Rows.Count - 1
                 Application.DoEvents()
                 If DT_Alumnos_2_Registros.Rows(k).Item("clave_unica") = clave_unica Then
                     For w As Long = 0 To DT_Alumnos_Carreras.Rows.Count - 1
@@ -1056,7 +1056,7 @@ Public Class FImportar_Grupos_DUI
         Catch ex As Exception
 
         End Try
-        Return CStr(0)
+        Return "0"
     End Function
 
     ''' <summary>
@@ -1069,7 +1069,7 @@ Public Class FImportar_Grupos_DUI
         Catch ex As Exception
 
         End Try
-        Return CStr(0)
+        Return "0"
     End Function
 
     ''' <summary>
@@ -1106,11 +1106,11 @@ Public Class FImportar_Grupos_DUI
             DA.SelectCommand.Parameters.Add("@dias", SqlDbType.VarChar, 7) 'establecemos los parametros de entrada del procedimiento almacenado
             DA.SelectCommand.Parameters("@dias").Value = gpos.dia
 
-            DA.SelectCommand.Parameters.Add("@hora_inicio", SqlDbType.Decimal, 5, CStr(2)) 'establecemos los parametros de entrada del procedimiento almacenado
+            DA.SelectCommand.Parameters.Add("@hora_inicio", SqlDbType.Decimal, 5, "2") 'establecemos los parametros de entrada del procedimiento almacenado
             ' "07:00" is sent as "07.00", i.e. 7.00. 07:30 becomes 7.30, not 7.5.
             DA.SelectCommand.Parameters("@hora_inicio").Value = gpos.orai.Replace(":", ".")
 
-            DA.SelectCommand.Parameters.Add("@hora_final", SqlDbType.Decimal, 5, CStr(2)) 'establecemos los parametros de entrada del procedimiento almacenado
+            DA.SelectCommand.Parameters.Add("@hora_final", SqlDbType.Decimal, 5, "2") 'establecemos los parametros de entrada del procedimiento almacenado
             DA.SelectCommand.Parameters("@hora_final").Value = gpos.oraf.Replace(":", ".")
 
             DA.SelectCommand.Parameters.Add("@clave_materia_estatus", SqlDbType.Int, 1) 'establecemos los parametros de entrada del procedimiento almacenado
@@ -1180,7 +1180,7 @@ Public Class FImportar_Grupos_DUI
         Dim hora_inicio As Decimal = 0.0
         Dim hora_fin As Decimal = 0.0
         Dim g As GRUPOS
-        For l As Short = 0 To CType(lgrupos.Count - 1, Short)
+        For l As Short = 0 To lgrupos.Count - 1
             g = lgrupos.Item(l)
             ' Hours stay in hh.mm form, with minutes as hundredths. 07:00 to 11:30 gives 11.30 -
             ' 7.00 = 4.30, which is over 4. 08:30 to 12:20 gives 3.90, which is not.
@@ -1222,7 +1222,7 @@ Public Class FImportar_Grupos_DUI
     ''' </summary>
     Private Function Cerrar_Dialogo(ByVal nombre_form As String, ByVal texto As String) As Boolean
         If Me.OwnedForms IsNot Nothing AndAlso Me.OwnedForms.Length > 0 Then
-            For i As Short = 0 To CShort(Me.OwnedForms.Length - 1)
+            For i As Short = 0 To Me.OwnedForms.Length - 1
                 If Me.OwnedForms(i).Name = nombre_form Then
                     Me.OwnedForms(i).TopMost = False
                     Me.OwnedForms(i).Close()
@@ -1563,11 +1563,11 @@ Public Class FImportar_Grupos_DUI
         entro = (dato_tipo(8) + dato_tipo(9)) * 256
         dui = (entro / 32) - 1  'Menos uno porque la última colummna es del manejador
         Try
-            For I As Short = 0 To CShort(dui)
+            For I As Short = 0 To dui
                 Dim Getindex As Short = 0
                 caracteres = ""
                 Application.DoEvents()
-                Do Until (Convert.ToInt32(dato_tipo(Getindex)) < 32 OrElse Convert.ToInt32(dato_tipo(Getindex)) > 127) OrElse Getindex > 10
+                Do Until (dato_tipo(Getindex) < 32 OrElse dato_tipo(Getindex) > 127) OrElse Getindex > 10
                     Application.DoEvents()
                     caracteres = caracteres & Convert.ToChar(dato_tipo(Getindex))
                     Getindex += 1
@@ -1619,9 +1619,9 @@ Public Class FImportar_Grupos_DUI
 
         If dt_CSQL IsNot Nothing AndAlso dt_CSQL.Rows.Count > 0 AndAlso lcampDBF IsNot Nothing AndAlso lcampDBF.Count > 0 Then
             Dim c As MComun.CAMPOS
-            For k As Short = 0 To CType(lcampDBF.Count - 1, Short)
+            For k As Short = 0 To lcampDBF.Count - 1
                 c = lcampDBF(k)
-                For g As Short = 0 To CType(dt_CSQL.Rows.Count - 1, Short)
+                For g As Short = 0 To dt_CSQL.Rows.Count - 1
                     If CStr(dt_CSQL.Rows(g).Item("columna")).Trim.ToUpper = c.nombre.ToUpper Then
                         existio = True
                         If MComun.RegularizaTipo(c.tipo, CStr(dt_CSQL.Rows(g).Item("tipo"))) = False Then

@@ -103,7 +103,7 @@ Module MComun
             For ind As Short = 0 To DT.Columns.Count - 1
                 ' DataType.Name yields .NET names such as "String" or "DateTime", the form
                 ' RegularizaTipo expects for tipoDBF; a table with no rows gives an empty list.
-                lcampos.Add(New CAMPOS(DT.Columns(ind).ColumnName.ToString, _
+                lcampos.Add(New CAMPOS(DT.Columns(ind).ColumnName, _
                                        DT.Columns(ind).DataType.Name, 0, 0))
             Next
         End If
@@ -137,7 +137,7 @@ Module MComun
         Dim msg As String = "", campo As CAMPOS, simbolo As String = ""
 
         For ind As Short = 0 To lCampos.Count - 1
-            campo = (lCampos.Item(ind))
+            campo = lCampos.Item(ind)
             If campo.falto = 1 Then
                 simbolo = "Columna: " & campo.nombre & " no existe"
             ElseIf campo.falto = 2 Then
