@@ -118,8 +118,7 @@ Public Class FImportar_Grupos_DUI
     ''' Runs the whole import after a file was chosen. It copies the DBF into GRUPOS_DUI, runs
     ''' Actualizar_GRUPOS_DUI, cleans teacher codes, checks cycles and confirms unknown teachers.
     ''' Then it splits the groups, deletes the term's English groups and inserts the new entries.
-    ''' Returns True only when the last step finishes. Every other path returns False, including
-    ''' those that reach the end without a Return, since False is Boolean's default.
+    ''' Returns True only when the last step finishes. Every other path returns False.
     ''' </summary>
     Public Function Inicia_Importacion() As Boolean
 
@@ -374,6 +373,7 @@ Public Class FImportar_Grupos_DUI
         ' Reached only on failure paths that don't return early. Clearing the flag keeps the next
         ' run from stopping at its first check.
         cancelo = False
+        Return False
     End Function
 
     ''' <summary>
