@@ -110,7 +110,7 @@ Public Class FImportar_Alumnos_DUI
                     Dim plan As Short = 0
                     Dim lalumnos_verificado As New ArrayList()
                     Dim lalumnos_error As ArrayList = Nothing
-                    Dim clave_errore As Short = 0, generacio As Short = 0
+                    Dim clave_errore As Short = 0, generacion As Short = 0
                     Dim clave_carrera_materia As String = ""
 
                     If Datos IsNot Nothing Then
@@ -142,7 +142,7 @@ Public Class FImportar_Alumnos_DUI
                                 ' with the same key are skipped.
                                 clave_carrera = Datos.Tables(1).Rows(i)("clave_carrera") 'obtiene clave carrera
                                 plan = Datos.Tables(1).Rows(i)("clave_plan_estudios") 'obtiene clave plan de estudios
-                                generacio = Datos.Tables(1).Rows(i)("generacion") 'obtiene el gneracion
+                                generacion = Datos.Tables(1).Rows(i)("generacion") 'obtiene el gneracion
 
                                 ' ----------------------------------------------------------------------------------------------------------------------------------
                                 ' busca si el alumno tiene 2 registros y me devueve el plan
@@ -151,7 +151,7 @@ Public Class FImportar_Alumnos_DUI
                                 Application.DoEvents()
                                 ' clave_carrera and plan are overwritten only when the student is
                                 ' in Tables(2) and has an active Tables(1) row. Otherwise the
-                                ' values from the current row stay. generacio is never replaced.
+                                ' values from the current row stay. generacion is never replaced.
                                 Validar_Alumno_2_Registros_AlumnosCarreras(Datos.Tables(2), Datos.Tables(1).Rows(i)("clave_unica"), clave_carrera, plan, Datos.Tables(1))
                                 Application.DoEvents()
                                 If cancelo Then Return False
@@ -183,7 +183,7 @@ Public Class FImportar_Alumnos_DUI
                                         ' parameters. 30 is passed as @cupo.
                                         clave_errore = Inserta_AlumnosInscripcion_BD(CStr(CLng(Datos.Tables(3).Rows(j)("cve_unica"))), CStr(CInt(Datos.Tables(3).Rows(j)("cve_mat"))), _
                                                 Datos.Tables(3).Rows(j)("cve_gpo"), clave_ciclo_escolar, _
-                                                periodo, clave_carrera, 30, oportunidad_deinscripcion, tipo_modalidad, sqlconexion, plan, clave_carrera_materia, generacio, _
+                                                periodo, clave_carrera, 30, oportunidad_deinscripcion, tipo_modalidad, sqlconexion, plan, clave_carrera_materia, generacion, _
                                                 Datos.Tables(3).Rows(j)("fecha"), usuario, claveMateria)
 
                                         ' 1 and 11 both count as success. Every other code (-2,
@@ -635,15 +635,15 @@ Public Class FImportar_Alumnos_DUI
     ' Objetivo: Eliminar la materia de Ingles del alumno en la tabla de INSCRIPCIONES
     ' ---------------------------------------------------------------------------------------------------------------------------
     Private Function Eliminar_Ingles_AlumnosInscripciones_BD() As DataSet
-        Dim comandoinserta As New SqlClient.SqlDataAdapter("Elimina_Ingles_AlumnosInscripciones2", sqlconexion)
+        Dim comandoelimina As New SqlClient.SqlDataAdapter("Elimina_Ingles_AlumnosInscripciones2", sqlconexion)
 
         ' inserto los parametros del procedimiento Elimina_Ingles_AlumnosInscripciones
-        comandoinserta.SelectCommand.Parameters.Add("@ciclo", SqlDbType.Char, 9)
-        comandoinserta.SelectCommand.Parameters("@ciclo").Value = clave_ciclo_escolar
-        comandoinserta.SelectCommand.Parameters.Add("@periodo", SqlDbType.Char, 2)
-        comandoinserta.SelectCommand.Parameters("@periodo").Value = periodo
+        comandoelimina.SelectCommand.Parameters.Add("@ciclo", SqlDbType.Char, 9)
+        comandoelimina.SelectCommand.Parameters("@ciclo").Value = clave_ciclo_escolar
+        comandoelimina.SelectCommand.Parameters.Add("@periodo", SqlDbType.Char, 2)
+        comandoelimina.SelectCommand.Parameters("@periodo").Value = periodo
 
-        comandoinserta.SelectCommand.CommandType = CommandType.StoredProcedure
+        comandoelimina.SelectCommand.CommandType = CommandType.StoredProcedure
 
         Dim ds As DataSet
 
@@ -652,8 +652,8 @@ Public Class FImportar_Alumnos_DUI
             sqlconexion.Open()
             Application.DoEvents()
             ds = New DataSet
-            comandoinserta.Fill(ds)
-            comandoinserta.Dispose()
+            comandoelimina.Fill(ds)
+            comandoelimina.Dispose()
             sqlconexion.Close()
 
             If ds IsNot Nothing Then
@@ -679,7 +679,7 @@ Public Class FImportar_Alumnos_DUI
         End Try
 
         If sqlconexion.State = ConnectionState.Open Then sqlconexion.Close()
-        comandoinserta.Dispose()
+        comandoelimina.Dispose()
         sqlconexion.Close()
         ds = Nothing
 
@@ -872,13 +872,13 @@ Public Class FImportar_Alumnos_DUI
         Dim DT_DBF As New DataTable
         Dim adapter As Data.OleDb.OleDbDataAdapter
 
-        Dim CADENA_CONEXION As String = "Provider=VFPOLEDB.1;Data Source="
-        Dim CADENA_CONEXION2 As String = ";CODEPAGE=1252"
+        Dim proveedor As String = "Provider=VFPOLEDB.1;Data Source="
+        Dim decodificador As String = ";CODEPAGE=1252"
         ' The path is wrapped in double quotes so spaces or semicolons in it do not split the
         ' connection string. CODEPAGE is passed to the Visual FoxPro provider for decoding text
         ' fields.
-        Dim CADENA_FINAL As String = CADENA_CONEXION & Chr(34) & strArchivo_Origen & Chr(34) & CADENA_CONEXION2
-        oledbconexion = New System.Data.OleDb.OleDbConnection(CADENA_FINAL)
+        Dim cadenaConexion As String = proveedor & Chr(34) & strArchivo_Origen & Chr(34) & decodificador
+        oledbconexion = New System.Data.OleDb.OleDbConnection(cadenaConexion)
         ' Strips the directory; the table name is everything before the first dot. Example:
         ' "C:\Datos\alumnos.dbf" gives "alumnos" and "inscr.v2.dbf" gives "inscr".
         Dim Quitar_Ruta As String = strArchivo_Origen.Substring(strArchivo_Origen.LastIndexOf("\") + 1)

@@ -245,8 +245,8 @@ Public Class FImportar_DUI
         Dim Act_x_alumno As Short = 0
         Dim no_opor As Short = 0
         Dim activo_alumno As Short = 0
-        Dim tipo_modalidad As Short
-        Dim tipo_exam_veces_material As Short = 4
+        Dim generacion As Short
+        Dim tipo_modalidad As Short = 4
 
         lab_son.Text = "?"
         lab_son.Refresh()
@@ -260,7 +260,7 @@ Public Class FImportar_DUI
                 carrera = DS_ALUMNOS.Tables(0).Rows(i).Item("clave_carrera")
                 plan = DS_ALUMNOS.Tables(0).Rows(i).Item("clave_plan_estudios")
                 activo_alumno = IIf(DS_ALUMNOS.Tables(0).Rows(i).Item("activo") = True, 1, 0)
-                tipo_modalidad = DS_ALUMNOS.Tables(0).Rows(i).Item("generacion")
+                generacion = DS_ALUMNOS.Tables(0).Rows(i).Item("generacion")
                 'Verifica si el Alumno está en 2 registros, saca sus datos
                 Validar_Alumno_2_Registros_AlumnosCarreras(DS_ALUMNOS.Tables(2), DS_ALUMNOS.Tables(0).Rows(i).Item("clave_unica"), carrera, plan, DS_ALUMNOS.Tables(0), activo_alumno)
                 Exit For
@@ -271,7 +271,7 @@ Public Class FImportar_DUI
         Dim claveTipoExamen As Short = 0
 
         If carrera <> "" Then
-            Dim kardex_actualizados As Short = 0
+            Dim planNuevo As Short = 0
             ' lab_son counts every kardex row, and lab_van shows the position in the whole table,
             ' not within this student's rows.
             lab_son.Text = DS_ALUMNOS.Tables(1).Rows.Count.ToString
@@ -295,9 +295,9 @@ Public Class FImportar_DUI
 
                     End If
                     'BUSCA SI HA CAMBIADO DE CLAVE DE MATERIA, SI ES CASO LO ACTUALIZA
-                    Dim claveMateria As String = ActualizaClaveMateria(CStr(DS_ALUMNOS.Tables(1).Rows(j).Item("cve_mat")).Trim, cve_unica, carrera, plan, DS_ALUMNOS.Tables(3), DS_ALUMNOS.Tables(4), kardex_actualizados)
+                    Dim claveMateria As String = ActualizaClaveMateria(CStr(DS_ALUMNOS.Tables(1).Rows(j).Item("cve_mat")).Trim, cve_unica, carrera, plan, DS_ALUMNOS.Tables(3), DS_ALUMNOS.Tables(4), planNuevo)
                     'OBTIENE EL NUMERO DE OPORTUNIDAD
-                    Dim Opor_Insertar As Short = Cacular_Numero_Oportunidad_Nueva(cve_unica, claveMateria, DS_ALUMNOS.Tables(1).Rows(j).Item("clave_ciclo_escolar"), DS_ALUMNOS.Tables(1).Rows(j).Item("per_imp"), Me.cadena_conexion, claveTipoExamen, carrera, plan, Act_x_alumno, no_opor, False, Me.parcialesxmateria, tipo_modalidad)
+                    Dim Opor_Insertar As Short = Cacular_Numero_Oportunidad_Nueva(cve_unica, claveMateria, DS_ALUMNOS.Tables(1).Rows(j).Item("clave_ciclo_escolar"), DS_ALUMNOS.Tables(1).Rows(j).Item("per_imp"), Me.cadena_conexion, claveTipoExamen, carrera, plan, Act_x_alumno, no_opor, False, Me.parcialesxmateria, generacion)
                     Dim Tipo_Exam_Insertar As Short = claveTipoExamen
                     ' As in ImportaTodos: type 4 rows take the opportunity returned above; every
                     ' other type takes Act_x_alumno.
@@ -313,20 +313,19 @@ Public Class FImportar_DUI
                     Application.DoEvents()
                     Dim edoMateria As Char = CStr(DS_ALUMNOS.Tables(1).Rows(j).Item("edo_mat")).Trim
                     Dim calificacion As String = DS_ALUMNOS.Tables(1).Rows(j).Item("calif_fin")
-                    ' Example: a key revalidated under a higher plan (plan 1, kardex_actualizados
-                    ' 3) gives 5. An unchanged key gives 4. A key swapped by the exception table
+                    ' Example: a key revalidated under a higher plan (plan 1, planNuevo 3)
+                    ' gives 5. An unchanged key gives 4. A key swapped by the exception table
                     ' leaves planNuevo equal to plan, which also gives 4.
-                    If claveMateria <> CStr(DS_ALUMNOS.Tables(1).Rows(j).Item("cve_mat")).Trim AndAlso Not plan = kardex_actualizados Then
-                        tipo_exam_veces_material = 5
+                    If claveMateria <> CStr(DS_ALUMNOS.Tables(1).Rows(j).Item("cve_mat")).Trim AndAlso Not plan = planNuevo Then
+                        tipo_modalidad = 5
                     Else
-                        tipo_exam_veces_material = 4
+                        tipo_modalidad = 4
                     End If
                     Ajusta_Datos_Excepcion(CStr(DS_ALUMNOS.Tables(1).Rows(j).Item("cve_ent")).Trim, plan, edoMateria, calificacion)
 
-                    ' Arguments go by position: tipo_exam_veces_material lands in tipo_modalidad,
-                    ' the 1/0 attendance flag in numero_asistencias, and tipo_modalidad in
-                    ' generacion. A failed insert shows its error and does not stop the loop.
-                    If Inserta_Kardex_BD(DS_ALUMNOS.Tables(1).Rows(j).Item("clave_ciclo_escolar"), DS_ALUMNOS.Tables(1).Rows(j).Item("per_imp"), claveMateria, DS_ALUMNOS.Tables(1).Rows(j).Item("cve_gpo"), Tipo_Exam_Insertar, CInt(DS_ALUMNOS.Tables(1).Rows(j).Item("rpe_sinod")), DS_ALUMNOS.Tables(1).Rows(j).Item("num_acta"), DS_ALUMNOS.Tables(1).Rows(j).Item("fecha_acta"), usuario, Opor_Insertar, cve_error, IIf(DS_ALUMNOS.Tables(1).Rows(j).Item("asistencia") = True, 1, 0), tipo_exam_veces_material, calificacion, edoMateria, cve_unica, carrera, plan, activo_alumno, tipo_modalidad) <> INSERCION.BIEN Then
+                    ' The 1/0 attendance flag goes in as numero_asistencias. A failed insert
+                    ' shows its error and does not stop the loop.
+                    If Inserta_Kardex_BD(DS_ALUMNOS.Tables(1).Rows(j).Item("clave_ciclo_escolar"), DS_ALUMNOS.Tables(1).Rows(j).Item("per_imp"), claveMateria, DS_ALUMNOS.Tables(1).Rows(j).Item("cve_gpo"), Tipo_Exam_Insertar, CInt(DS_ALUMNOS.Tables(1).Rows(j).Item("rpe_sinod")), DS_ALUMNOS.Tables(1).Rows(j).Item("num_acta"), DS_ALUMNOS.Tables(1).Rows(j).Item("fecha_acta"), usuario, Opor_Insertar, cve_error, IIf(DS_ALUMNOS.Tables(1).Rows(j).Item("asistencia") = True, 1, 0), tipo_modalidad, calificacion, edoMateria, cve_unica, carrera, plan, activo_alumno, generacion) <> INSERCION.BIEN Then
                         MessageBox.Show(cve_error, "ERROR", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     End If
                     lab_van.Text = j + 1
@@ -363,7 +362,7 @@ Public Class FImportar_DUI
         Dim no_opor As Short = 0
         Dim edo_materia As String = ""
         Dim activo_alumno As Short = 0
-        Dim tipo_exam_veces_material As Short = 4
+        Dim tipo_modalidad As Short = 4
 
         lab_son.Text = DS_ALUMNOS.Tables(0).Rows.Count
         lab_son.Refresh()
@@ -394,7 +393,7 @@ Public Class FImportar_DUI
 
                 Dim Tipo_Examen As String = ""
                 Dim claveTipoExamen As Short = 0
-                Dim kardex_actualizados As Short = 0
+                Dim planNuevo As Short = 0
                 For j As Long = 0 To DS_ALUMNOS.Tables(1).Rows.Count - 1
                     Application.DoEvents()
                     If CLng(DS_ALUMNOS.Tables(0).Rows(i).Item("clave_unica")) = CLng(DS_ALUMNOS.Tables(1).Rows(j).Item("cve_unica")) Then
@@ -415,7 +414,7 @@ Public Class FImportar_DUI
 
                         End If
                         'BUSCA SI HA CAMBIADO DE CLAVE DE MATERIA, SI ES CASO LO ACTUALIZA
-                        Dim claveMateria As String = ActualizaClaveMateria(CStr(DS_ALUMNOS.Tables(1).Rows(j).Item("cve_mat")).Trim, DS_ALUMNOS.Tables(0).Rows(i).Item("clave_unica"), carrera, plan, DS_ALUMNOS.Tables(3), DS_ALUMNOS.Tables(4), kardex_actualizados)
+                        Dim claveMateria As String = ActualizaClaveMateria(CStr(DS_ALUMNOS.Tables(1).Rows(j).Item("cve_mat")).Trim, DS_ALUMNOS.Tables(0).Rows(i).Item("clave_unica"), carrera, plan, DS_ALUMNOS.Tables(3), DS_ALUMNOS.Tables(4), planNuevo)
                         'OBTIENE EL NUMERO DE OPORTUNIDAD
                         Dim Calcular_No_Opor As New Calcular_No_Oportunidad.CCalcularNoOportunidad(DS_ALUMNOS.Tables(0).Rows(i).Item("clave_unica"), claveMateria, DS_ALUMNOS.Tables(1).Rows(j).Item("clave_ciclo_escolar"), DS_ALUMNOS.Tables(1).Rows(j).Item("per_imp"), Me.cadena_conexion, claveTipoExamen, carrera, plan, parcialesxmateria)
                         Application.DoEvents()
@@ -442,15 +441,15 @@ Public Class FImportar_DUI
                         Application.DoEvents()
                         Dim edoMateria As Char = CStr(DS_ALUMNOS.Tables(1).Rows(j).Item("edo_mat")).Trim
                         Dim calificacion As String = CStr(DS_ALUMNOS.Tables(1).Rows(j).Item("calif_fin")).Trim
-                        If claveMateria <> CStr(DS_ALUMNOS.Tables(1).Rows(j).Item("cve_mat")).Trim AndAlso Not plan = kardex_actualizados Then
-                            tipo_exam_veces_material = 5
+                        If claveMateria <> CStr(DS_ALUMNOS.Tables(1).Rows(j).Item("cve_mat")).Trim AndAlso Not plan = planNuevo Then
+                            tipo_modalidad = 5
                         Else
-                            tipo_exam_veces_material = 4
+                            tipo_modalidad = 4
                         End If
                         ' As in ImportarUno, both the state and the grade are rewritten.
                         Ajusta_Datos_Excepcion(CStr(DS_ALUMNOS.Tables(1).Rows(j).Item("cve_ent")).Trim, plan, edoMateria, calificacion)
 
-                        If Inserta_Kardex_BD(DS_ALUMNOS.Tables(1).Rows(j).Item("clave_ciclo_escolar"), DS_ALUMNOS.Tables(1).Rows(j).Item("per_imp"), claveMateria, DS_ALUMNOS.Tables(1).Rows(j).Item("cve_gpo"), Tipo_Exam_Insertar, CInt(DS_ALUMNOS.Tables(1).Rows(j).Item("rpe_sinod")), DS_ALUMNOS.Tables(1).Rows(j).Item("num_acta"), DS_ALUMNOS.Tables(1).Rows(j).Item("fecha_acta"), usuario, Opor_Insertar, cve_error, IIf(DS_ALUMNOS.Tables(1).Rows(j).Item("asistencia") = True, 1, 0), tipo_exam_veces_material, calificacion, edoMateria, DS_ALUMNOS.Tables(0).Rows(i).Item("clave_unica"), carrera, plan, activo_alumno, DS_ALUMNOS.Tables(0).Rows(i).Item("generacion")) <> INSERCION.BIEN Then
+                        If Inserta_Kardex_BD(DS_ALUMNOS.Tables(1).Rows(j).Item("clave_ciclo_escolar"), DS_ALUMNOS.Tables(1).Rows(j).Item("per_imp"), claveMateria, DS_ALUMNOS.Tables(1).Rows(j).Item("cve_gpo"), Tipo_Exam_Insertar, CInt(DS_ALUMNOS.Tables(1).Rows(j).Item("rpe_sinod")), DS_ALUMNOS.Tables(1).Rows(j).Item("num_acta"), DS_ALUMNOS.Tables(1).Rows(j).Item("fecha_acta"), usuario, Opor_Insertar, cve_error, IIf(DS_ALUMNOS.Tables(1).Rows(j).Item("asistencia") = True, 1, 0), tipo_modalidad, calificacion, edoMateria, DS_ALUMNOS.Tables(0).Rows(i).Item("clave_unica"), carrera, plan, activo_alumno, DS_ALUMNOS.Tables(0).Rows(i).Item("generacion")) <> INSERCION.BIEN Then
                             MessageBox.Show(cve_error, "ERROR", MessageBoxButtons.OK, MessageBoxIcon.Error)
                         End If
 
@@ -528,7 +527,7 @@ Public Class FImportar_DUI
     ''' </summary>
     Private Function Inserta_Kardex_BD(ByVal clave_ciclo_escolar As String, ByVal periodo As String, ByVal clave_materia As String, ByVal clave_grupo As String, ByVal tipo_examen As Short, ByVal rpe_profesor As String, ByVal no_acta As String, ByVal fecha_acta As String, ByVal modifico As String, ByVal no_oportunidad As Short, ByRef errorr As String, ByVal numero_asistencias As Short, ByVal tipo_modalidad As Short, ByVal calificacion As String, ByVal edo_materia As String, ByVal clave_unica As String, ByVal carrera As String, ByVal plan As Short, ByVal activo As Short, ByVal generacion As Short) As INSERCION
         Dim dataadapter_SQL As New System.Data.SqlClient.SqlDataAdapter("Inserta_kardex_para_dui2", sqlconexion)
-        Dim dt_matriculas As DataTable = Nothing
+        Dim dtInserta As DataTable = Nothing
         errorr = ""
         Try
             With dataadapter_SQL
@@ -604,15 +603,15 @@ Public Class FImportar_DUI
             sqlconexion.Open()
             Application.DoEvents()
 
-            dt_matriculas = New DataTable
-            dataadapter_SQL.Fill(dt_matriculas)
+            dtInserta = New DataTable
+            dataadapter_SQL.Fill(dtInserta)
             dataadapter_SQL.Dispose()
             sqlconexion.Close()
 
-            If dt_matriculas IsNot Nothing AndAlso dt_matriculas.Rows.Count > 0 AndAlso dt_matriculas.Rows(0).Item(0) = 1 Then
+            If dtInserta IsNot Nothing AndAlso dtInserta.Rows.Count > 0 AndAlso dtInserta.Rows(0).Item(0) = 1 Then
                 Return INSERCION.BIEN
 
-            ElseIf dt_matriculas IsNot Nothing AndAlso dt_matriculas.Rows.Count > 0 AndAlso dt_matriculas.Rows(0).Item(0) = -1 Then
+            ElseIf dtInserta IsNot Nothing AndAlso dtInserta.Rows.Count > 0 AndAlso dtInserta.Rows(0).Item(0) = -1 Then
                 errorr = "Ocurrió un error al insertar en KARDEX"
                 Return INSERCION.MAL
 
@@ -1326,9 +1325,9 @@ Public Class FImportar_DUI
     ''' </summary>
     Private Function Importar_DBF_SQL() As DataTable
         Dim dt As New DataTable
-        Dim connecionString As String = "Provider=VFPOLEDB.1;Data Source="
+        Dim proveedor As String = "Provider=VFPOLEDB.1;Data Source="
         Dim decodificador As String = ";CODEPAGE=1252"
-        Dim cadenaConexion As String = connecionString & """" & strArchivo_Origen & """" & decodificador
+        Dim cadenaConexion As String = proveedor & """" & strArchivo_Origen & """" & decodificador
         oledbconexion = New OleDb.OleDbConnection(cadenaConexion)
         Dim sNombreArchivo As String = strArchivo_Origen.Substring(strArchivo_Origen.LastIndexOf("\") + 1)
         Dim dataadapter As New OleDb.OleDbDataAdapter(sNombreArchivo.Substring(0, sNombreArchivo.IndexOf(".")), oledbconexion)
@@ -1395,9 +1394,9 @@ Public Class FImportar_DUI
     ''' Nothing, which becomes 0 as a Short.
     ''' </summary>
     Private Function ConsultaParcialesxMateria_TE() As Short
-        Dim strCartaUrgetes As String = " select parcialesxmateria from facultad "
+        Dim strParcialesxMateria As String = " select parcialesxmateria from facultad "
         Dim dt As New DataTable
-        Dim dataadapter_SQL As New System.Data.SqlClient.SqlDataAdapter(strCartaUrgetes, sqlconexion)
+        Dim dataadapter_SQL As New System.Data.SqlClient.SqlDataAdapter(strParcialesxMateria, sqlconexion)
         dataadapter_SQL.SelectCommand.CommandType = CommandType.Text
         Try
             Application.DoEvents()
@@ -1424,13 +1423,13 @@ Public Class FImportar_DUI
     End Function
 
     Friend Overloads Function Cacular_Numero_Oportunidad_Nueva(ByVal clave_unica As String, ByVal clave_materia As String, ByVal ciclo As String, ByVal periodo As String, ByVal cadena_conexion As String, ByVal clave_tipo_examen As Short, ByVal carrera As String, ByVal plan As Short, ByRef oportunidad_insertar As Short, ByRef tipo_examen_insertar As Short, ByVal insertar_kardex As Boolean, ByVal parcialesxmateria As Short, ByVal generacion As Short) As Short
-        Dim letipo_examen As String = ""
+        Dim cve_error As String = ""
         Dim retorno_oportunidad As Short = 0
         oportunidad_insertar = 0
         tipo_examen_insertar = 0
 
         Dim Calcular_No_Opor As New Calcular_No_Oportunidad.CCalcularNoOportunidad(clave_unica, clave_materia, ciclo, periodo, cadena_conexion, clave_tipo_examen, carrera, plan, parcialesxmateria)
-        Calcular_No_Opor.Calcula_Oportunidad_Nueva_DUI(letipo_examen, oportunidad_insertar, retorno_oportunidad, "", generacion)
+        Calcular_No_Opor.Calcula_Oportunidad_Nueva_DUI(cve_error, oportunidad_insertar, retorno_oportunidad, "", generacion)
         Calcular_No_Opor = Nothing
         Return retorno_oportunidad
     End Function

@@ -242,20 +242,20 @@ Public Class FImportar_Grupos_DUI
                     If cancelo = True Then : Return False : Exit Function : End If
                     ' Fills clave_carrera_materia from the procedure's second result set; the
                     ' value is passed to every insert.
-                    Dim DTraee As DataTable = Consulta_GRUPOS_DUI_BD(clave_carrera_materia)
+                    Dim DT_Grupos As DataTable = Consulta_GRUPOS_DUI_BD(clave_carrera_materia)
                     Dim berror As Boolean = False
                     lgrupos = Nothing
 
                     If cancelo = True Then : Return False : Exit Function : End If
-                    If DTraee IsNot Nothing AndAlso DTraee.Rows.Count > 0 Then
+                    If DT_Grupos IsNot Nothing AndAlso DT_Grupos.Rows.Count > 0 Then
 
                         ' The Short loop counter limits this step to 32767 rows.
-                        For v As Short = 0 To DTraee.Rows.Count - 1
+                        For v As Short = 0 To DT_Grupos.Rows.Count - 1
                             If cancelo = True Then : Return False : Exit Function : End If
                             berror = False
                             ' lgrupos is shared by all rows of this run, so entries from later rows
                             ' can merge into entries from earlier rows.
-                            lgrupos = Valida_Salon_vs_Horario(DTraee.Rows(v), lgrupos, berror)
+                            lgrupos = Valida_Salon_vs_Horario(DT_Grupos.Rows(v), lgrupos, berror)
 
                             If cancelo = True Then : Return False : Exit Function : End If
                             If berror = True Then
@@ -1332,11 +1332,11 @@ Public Class FImportar_Grupos_DUI
 
         Dim DT As New DataTable         'declaramos el adaptador que hara la conexion con la BD
         Dim OleDB_DA As OleDb.OleDbDataAdapter
-        Dim Cadena As String = "Provider=VFPOLEDB.1;Data Source="
-        Dim Cadena2 As String = ";CODEPAGE=1252"
-        Dim Cadena3 As String = Cadena + Chr(34) + strArchivo_Origen + Chr(34) + Cadena2
+        Dim proveedor As String = "Provider=VFPOLEDB.1;Data Source="
+        Dim decodificador As String = ";CODEPAGE=1252"
+        Dim cadenaConexion As String = proveedor + Chr(34) + strArchivo_Origen + Chr(34) + decodificador
 
-        oledbconexion = New OleDbConnection(Cadena3)                    ' se intanacia la conexion con todo y la cadena de conexion para accesar a los archivos *.dbf
+        oledbconexion = New OleDbConnection(cadenaConexion)                    ' se intanacia la conexion con todo y la cadena de conexion para accesar a los archivos *.dbf
         Dim archivo As String = strArchivo_Origen.Substring(strArchivo_Origen.LastIndexOf("\") + 1)             'obtermos el indice donde esta el filename, esto esta entre el ultimo \, y el punto
         ' The table name is the file name up to its first dot: "C:\datos\grupos.dbf" gives
         ' "grupos".
